@@ -44,6 +44,7 @@ Partial Class frmRALNEZOComm
         Me.lblCustPhone = New System.Windows.Forms.Label()
         Me.btnRelicOK = New System.Windows.Forms.Button()
         Me.btnRelicCancel = New System.Windows.Forms.Button()
+        Me.mcCalendar = New System.Windows.Forms.MonthCalendar()
         CType(Me.dgvCars, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.grpWhichTrans.SuspendLayout()
         Me.SuspendLayout()
@@ -258,11 +259,18 @@ Partial Class frmRALNEZOComm
         Me.btnRelicCancel.Text = "&Cancel"
         Me.btnRelicCancel.UseVisualStyleBackColor = True
         '
+        'mcCalendar
+        '
+        Me.mcCalendar.Location = New System.Drawing.Point(12, 42)
+        Me.mcCalendar.Name = "mcCalendar"
+        Me.mcCalendar.TabIndex = 17
+        '
         'frmRALNEZOComm
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(708, 537)
+        Me.Controls.Add(Me.mcCalendar)
         Me.Controls.Add(Me.btnRelicCancel)
         Me.Controls.Add(Me.btnRelicOK)
         Me.Controls.Add(Me.lblCustPhone)
@@ -311,5 +319,6 @@ Partial Class frmRALNEZOComm
     Friend WithEvents lblCustPhone As System.Windows.Forms.Label
     Friend WithEvents btnRelicOK As System.Windows.Forms.Button
     Friend WithEvents btnRelicCancel As System.Windows.Forms.Button
+    Friend WithEvents mcCalendar As System.Windows.Forms.MonthCalendar
 
 End Class

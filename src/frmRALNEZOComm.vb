@@ -49,6 +49,7 @@ Public Class frmRALNEZOComm
         Me.txtVin.Visible = False
         Me.btnCheckVin.Visible = False
         Me.rtbFirstDownload.Visible = False
+        Me.mcCalendar.Visible = False
 
         Dim args() As String = GetCommandLineArgs()
         TraceString &= "args(0)=" & args(0) & "-"
@@ -504,6 +505,7 @@ Public Class frmRALNEZOComm
             If Not IsDBNull(ds.Tables("s_dealers").Rows(0).Item("Active")) Then
                 Active = ds.Tables("s_dealers").Rows(0).Item("active")
             End If
+        End If
             If ds.Tables("s_dealers").Rows.Count > 0 And MaxUsers > 0 Then
                 'Check if an ACH Voided check has been mailed.
 
@@ -641,7 +643,6 @@ Public Class frmRALNEZOComm
 
             reply &= vbTab & " "
             IO.File.WriteAllText(TheDir & "\dcscomm.in", reply)
-        End If
 
         Application.Exit()
 
@@ -1947,7 +1948,11 @@ Public Class frmRALNEZOComm
 
     End Sub
     Private Sub ShowCalendar()
-
+        Me.dgvCars.Visible = False
+        Me.txtResults.Visible = False
+        Me.btnOk.Visible = False
+        Me.mcCalendar.Visible = True
+        Me.Text = "Calendar"
     End Sub
 
 
