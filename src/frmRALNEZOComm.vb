@@ -1255,7 +1255,7 @@ Public Class frmRALNEZOComm
         Me.dgvCars.Columns.Add("Body", "Body")
         Me.dgvCars.Columns.Add("Number", "Number")
         Me.dgvCars.Columns.Add("EngNum", "Engine Number")
-        Me.dgvCars.Columns("number").Visible = False
+        Me.dgvCars.Columns("Number").Visible = False
 
         Me.dgvCars.Columns("Year").Width = 40
         Me.dgvCars.Columns("Make").Width = 80
@@ -1422,6 +1422,7 @@ Public Class frmRALNEZOComm
                 Case 905
                     Results(0) = "Error " & CStr(retcode) & ": Username/password cannot be authenticated or code supplied is not valid"
             End Select
+            selectResults(0)
 
 
         End If
@@ -1452,6 +1453,7 @@ Public Class frmRALNEZOComm
         Dim tvar As String
 
         If Not Me.rtbAgreement.Visible And Not Me.rtbFirstDownload.Visible Then
+            Index = Me.dgvCars.SelectedRows(0).Index
             Dim trans As String = Me.dgvCars.Rows(Index).Cells("trans").Value.ToString.Trim
             Dim transOpt1 As String = Me.dgvCars.Rows(Index).Cells("transOpt1").Value.ToString.Trim
             Dim transOpt2 As String = Me.dgvCars.Rows(Index).Cells("transOpt2").Value.ToString.Trim
