@@ -12,7 +12,7 @@
         While Not IO.Directory.Exists(IO.Path.Combine(repo, "src", "sql"))
             repo = IO.Path.GetDirectoryName(repo)
         End While
-        Dim display As Process = Service("Xvfb", "-displayfd 1 -screen 0 1024x768x24 -nolisten tcp")
+        Dim display As Process = Service("Xvfb", "-displayfd 1 -noreset -screen 0 1024x768x24 -nolisten tcp")
         Environment.SetEnvironmentVariable("DISPLAY", ":" & display.StandardOutput.ReadLine())
         Dim standIns As Process = Service("mono", Quote(IO.Path.Combine(Bin, "StandIns.exe")) & " " & Quote(IO.Path.Combine(repo, "src", "sql")) & " " & Quote(NewFolder("sql")))
         Assert.AreEqual("ready", standIns.StandardOutput.ReadLine())
@@ -129,11 +129,15 @@ Public Class Job
         Return found.Split(ControlChars.Lf)(0)
     End Function
 
-    'Answers the message box (or presses the default button of the window) with that title.
+    'Answers the message box with that title as a user would, again while it stays open.
     Public Sub Answer(ByVal title As String)
         Dim found As String = Window(title)
         Assert.AreNotEqual("", found, "no window """ & title & """")
-        Harness.XDoTool("windowfocus " & found & " key Return")
+        Harness.Eventually(Function()
+                               Harness.XDoTool("windowfocus " & found & " key Return")
+                               Threading.Thread.Sleep(300)
+                               Return Harness.XDoTool("search --name " & Harness.Quote("^" & title & "$")) = ""
+                           End Function)
     End Sub
 
     Public Sub Ends()
