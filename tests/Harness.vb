@@ -73,6 +73,14 @@
         End Using
     End Function
 
+    Public Shared Sub Insert(ByVal table As String, ByVal columns As String, ParamArray values As Object())
+        Dim names(values.Length - 1) As String
+        For i As Integer = 0 To values.Length - 1
+            names(i) = "@p" & i
+        Next
+        ServiceManager("INSERT INTO " & table & " (" & columns & ") VALUES (" & String.Join(", ", names) & ")", values)
+    End Sub
+
     'The ServiceManager database that SMinfo.ini names, reached as Star Comm reaches it.
     Public Shared Function ServiceManager(ByVal sql As String, ParamArray values As Object()) As DataTable
         Using connection As New SqlClient.SqlConnection("Data Source=127.0.0.1\SMSQL;database=ServiceManager;uid=sm;pwd=sm")

@@ -19,10 +19,10 @@ Public Class ServiceManagerTests
     End Function
 
     <Test> Public Sub ExportWritesVehiclesAndCustomersAndEmptiesTheTable()
-        Dim vehicle As String = "INSERT INTO SMexport (stock, caryear, carmake, carfullmodel, engine, body, odometer, vin, license, carcomm, color, cyl, action, oldstock"
-        Harness.ServiceManager(vehicle & ", lname) VALUES (@p0, '2007', 'HONDA', 'ACCORD EX', '2.4L', 'Sedan', @p1, 'JHMCM565X7C000001', 'ABC123', 'Clean', 'Blue', '4', 'NEW', 'S0', '')", "S1", 45123)
-        Harness.ServiceManager(vehicle & ", lname, fname, adr_no, adr_stn, zip, city, state, h_phone, w_phone, custcomm, ssn) VALUES (@p0, '2000', 'FORD', 'F150 XLT', '4.6L', 'Pickup', @p1, " & _
-                               "'1FTRX18L3YNA00001', 'XYZ789', 'Dent', 'Red', '8', 'SOLD', '', 'Smith', 'Pat', '12', 'Main Street', '62701', 'Springfield', 'IL', '5550100', '5550101', 'Regular', '000-00-0000')", "S2", 98765)
+        Dim vehicle As String = "stock, caryear, carmake, carfullmodel, engine, body, odometer, vin, license, carcomm, color, cyl, action, oldstock, lname"
+        Harness.Insert("SMexport", vehicle, "S1", "2007", "HONDA", "ACCORD EX", "2.4L", "Sedan", 45123, "JHMCM565X7C000001", "ABC123", "Clean", "Blue", "4", "NEW", "S0", "")
+        Harness.Insert("SMexport", vehicle & ", fname, adr_no, adr_stn, zip, city, state, h_phone, w_phone, custcomm, ssn", "S2", "2000", "FORD", "F150 XLT", "4.6L", "Pickup", 98765, _
+                       "1FTRX18L3YNA00001", "XYZ789", "Dent", "Red", "8", "SOLD", "", "Smith", "Pat", "12", "Main Street", "62701", "Springfield", "IL", "5550100", "5550101", "Regular", "000-00-0000")
         Job.Start("18", "4411")
         Job.Ends()
         CollectionAssert.AreEqual({"""S1"",""2007"",""HONDA"",""ACCORD EX"",""2.4L"",""Sedan"",""45123"",""JHMCM565X7C000001"",""ABC123"",""Clean"",""Blue"",""4"",""NEW"",""S0"""}, Written("*.ama"))
@@ -60,7 +60,7 @@ Public Class ServiceManagerTests
     End Sub
 
     <Test> Public Sub GetReadiesAreWrittenAndTheTableEmptied()
-        Harness.ServiceManager("INSERT INTO SMgetready (dor, stock, license, egrreqby, egrworkreq) VALUES (@p0, 'S1', 'ABC123', 'Pat', 'Detail')", New Date(2026, 12, 1))
+        Harness.Insert("SMgetready", "dor, stock, license, egrreqby, egrworkreq", New Date(2026, 12, 1), "S1", "ABC123", "Pat", "Detail")
         Job.Start("20", "4411")
         Job.Ends()
         CollectionAssert.AreEqual({"""" & New Date(2026, 12, 1).ToShortDateString() & """,""S1"",""ABC123"",""Pat"",""Detail""" & Environment.NewLine}, Written("*.egr"))
