@@ -74,8 +74,6 @@ Public Class SqlServerStandIn
                         Run(db, request.Unicode(request.Remaining \ 2), New List(Of SqliteParameter), w, False)
                     Case &H3
                         Rpc(db, request, w)
-                    Case &H6 'attention
-                        Done(w, &HFD, &H20, 0)
                     Case Else
                         Exit Do
                 End Select
@@ -182,20 +180,13 @@ Public Class SqlServerStandIn
 
     Private Sub Rpc(ByVal db As SqliteConnection, ByVal request As TdsReader, ByVal w As IO.BinaryWriter)
         request.Pos = request.I32()
-        Dim nameLength As Integer = request.U16()
-        Dim procedure As String = If(nameLength = &HFFFF, "#" & request.U16(), request.Unicode(nameLength))
-        request.Pos += 2
+        request.Pos += 6 'sp_executesql, by its number, and the option flags
         Dim values As New List(Of SqliteParameter)
         While request.Remaining > 0
             Dim name As String = request.Unicode(request.U8())
             request.Pos += 1
             values.Add(New SqliteParameter(name, If(request.Value(), DBNull.Value)))
         End While
-        If procedure <> "#10" AndAlso procedure.ToLower() <> "sp_executesql" Then
-            ErrorToken(w, 2812, "Could not find stored procedure '" & procedure & "'.")
-            Done(w, &HFE, 2, 0)
-            Return
-        End If
         Dim sql As String = values(0).Value
         values.RemoveRange(0, Math.Min(2, values.Count))
         Run(db, sql, values, w, True)
@@ -253,9 +244,7 @@ Public Class SqlServerStandIn
     Private Shared Sub TypeInfo(ByVal w As IO.BinaryWriter, ByVal fieldType As Type)
         Select Case Type.GetTypeCode(fieldType)
             Case TypeCode.Boolean : w.Write(New Byte() {&H68, 1})
-            Case TypeCode.Byte, TypeCode.Int16, TypeCode.Int32 : w.Write(New Byte() {&H26, 4})
-            Case TypeCode.Int64 : w.Write(New Byte() {&H26, 8})
-            Case TypeCode.Single, TypeCode.Double : w.Write(New Byte() {&H6D, 8})
+            Case TypeCode.Int32 : w.Write(New Byte() {&H26, 4})
             Case TypeCode.Decimal : w.Write(New Byte() {&H6A, 17, 38, 4})
             Case TypeCode.DateTime : w.Write(New Byte() {&H6F, 8})
             Case Else
@@ -268,21 +257,15 @@ Public Class SqlServerStandIn
     Private Shared Sub Column(ByVal w As IO.BinaryWriter, ByVal fieldType As Type, ByVal value As Object)
         Dim code As TypeCode = Type.GetTypeCode(fieldType)
         If value Is Nothing Then
-            If code = TypeCode.String OrElse code = TypeCode.Object Then w.Write(CUShort(&HFFFF)) Else w.Write(CByte(0))
+            If code = TypeCode.Boolean OrElse code = TypeCode.Int32 OrElse code = TypeCode.Decimal OrElse code = TypeCode.DateTime Then w.Write(CByte(0)) Else w.Write(CUShort(&HFFFF))
             Return
         End If
         Select Case code
             Case TypeCode.Boolean
                 w.Write(New Byte() {1, If(CBool(value), 1, 0)})
-            Case TypeCode.Byte, TypeCode.Int16, TypeCode.Int32
+            Case TypeCode.Int32
                 w.Write(CByte(4))
-                w.Write(Convert.ToInt32(value))
-            Case TypeCode.Int64
-                w.Write(CByte(8))
-                w.Write(Convert.ToInt64(value))
-            Case TypeCode.Single, TypeCode.Double
-                w.Write(CByte(8))
-                w.Write(Convert.ToDouble(value))
+                w.Write(CInt(value))
             Case TypeCode.Decimal
                 Dim number As Decimal = Convert.ToDecimal(value)
                 Dim parts As Integer() = Decimal.GetBits(Decimal.Truncate(Math.Round(Math.Abs(number) * 10000D)))
@@ -377,16 +360,13 @@ Public Class SqlServerStandIn
         Public Function Value() As Object
             Dim type As Integer = U8()
             Select Case type
-                Case &H26, &H68, &H6D, &H6F 'INTN, BITN, FLTN, DATETIMN
+                Case &H26, &H6F 'INTN, DATETIMN
                     U8()
                     Dim length As Integer = U8()
                     If length = 0 Then Return Nothing
-                    If type = &H68 Then Return U8() <> 0
                     If type = &H26 Then Return Integer64(length)
-                    If type = &H6D Then Return If(length = 4, CDbl(BitConverter.ToSingle(Take(4), 0)), BitConverter.ToDouble(Take(8), 0))
-                    If length = 4 Then Return New DateTime(1900, 1, 1).AddDays(U16()).AddMinutes(U16())
-                    Return New DateTime(1900, 1, 1).AddDays(I32()).AddMilliseconds(Math.Round(CUInt(I32() And &HFFFFFFFFL) * 10 / 3))
-                Case &H6A, &H6C 'DECIMALN, NUMERICN
+                    Return New DateTime(1900, 1, 1).AddDays(I32()).AddMilliseconds(Math.Round((I32() And &HFFFFFFFFL) * 10 / 3))
+                Case &H6C 'NUMERICN, as decimal parameters come
                     U8()
                     U8()
                     Dim scale As Integer = U8()
@@ -399,7 +379,7 @@ Public Class SqlServerStandIn
                 Case &H28 'DATEN
                     If U8() = 0 Then Return Nothing
                     Return New DateTime(1, 1, 1).AddDays(Integer64(3))
-                Case &HE7, &HEF, &HA7, &HAF 'NVARCHAR, NCHAR, BIGVARCHR, BIGCHAR
+                Case &HE7, &HA7, &HAF 'NVARCHAR, BIGVARCHR, BIGCHAR
                     U16()
                     Pos += 5
                     Dim length As Integer = U16()
