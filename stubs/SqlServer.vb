@@ -79,7 +79,7 @@ Public Class SqlServerStandIn
                 End Select
                 Send(stream, Bytes(w))
             Loop
-        Catch ex As Exception
+        Catch ex As Exception 'the client went away or sent what this stand-in does not speak
         Finally
             If db IsNot Nothing Then db.Dispose()
             client.Close()

@@ -73,6 +73,12 @@
         End Using
     End Function
 
+    'The dealer's details as the dealer program leaves them for the CARFAX jobs.
+    Public Shared Sub CompanyInfo(ByVal folder As String)
+        IO.File.WriteAllText(folder & "CARFAXCompinfo.txt", String.Join(vbTab, "Main Street Motors", "555-010-0100", "12 Main Street", _
+                                                                        "Springfield", "IL", "62701", "4411") & vbCrLf)
+    End Sub
+
     Public Shared Sub Insert(ByVal table As String, ByVal columns As String, ParamArray values As Object())
         Dim names(values.Length - 1) As String
         For i As Integer = 0 To values.Length - 1

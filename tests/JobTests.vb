@@ -110,15 +110,10 @@ Public Class JobTests
         Assert.AreNotEqual("", Job.Window(title))
     End Sub
 
-    Private Sub CompanyInfo()
-        IO.File.WriteAllText(Job.Work & "CARFAXCompinfo.txt", String.Join(vbTab, "Main Street Motors", "555-010-0100", "12 Main Street", _
-                                                                         "Springfield", "IL", "62701", "4411") & vbCrLf)
-    End Sub
-
     <TestCase(True)>
     <TestCase(False)>
     Public Sub CarfaxLicenceCheckRefusesTheVinDecode(ByVal agreed As Boolean)
-        CompanyInfo()
+        Harness.CompanyInfo(Job.Work)
         IO.Directory.CreateDirectory(Job.Work & "carfax")
         If agreed Then IO.File.WriteAllText(Job.Work & "carfax/carfax.ok", "agreed")
         Job.Start("8", "1G1JC52F747100001", Job.App, Job.Work)
@@ -129,7 +124,7 @@ Public Class JobTests
     End Sub
 
     <Test> Public Sub RepairOrdersAreSentToCarfax()
-        CompanyInfo()
+        Harness.CompanyInfo(Job.Work)
         IO.File.WriteAllText(Job.Work & "ro.txt", _
             String.Join(vbTab, "M1", "12/01/2026", "HONDA", "ACCORD", "2007", "45,123", "JHMCM565X7C000001", "OIL", "Oil change", "T1", "APC1") & vbCrLf & _
             String.Join(vbTab, "M1", "12/02/2026", "FORD", "F150", "2000", "98,765", "1FTRX18L3YNA00001", "BRK", "Brakes ""front""", "T2", "APC2") & vbCrLf)

@@ -81,7 +81,7 @@ Public Class VinDecodeTests
     <Test> Public Sub AgreeingWritesCarfaxOkThenTheVinIsDecoded()
         Dim shop As String = Harness.NewFolder("shop")
         IO.Directory.CreateDirectory(shop & "carfax")
-        IO.File.WriteAllText(shop & "CARFAXCompinfo.txt", String.Join(vbTab, "Main Street Motors", "555-010-0100", "12 Main Street", "Springfield", "IL", "62701", "4411"))
+        Harness.CompanyInfo(shop)
         For Each field As String() In {New String() {"PSPath2", shop}, New String() {"AgreementOKFile", shop & "carfax\carfax.ok"}, _
                                        New String() {"PSVin", "1G1JC52F747100001"}, New String() {"PSSavePath", Save}}
             GetType(Starcomm.frmRALNEZOComm).GetField(field(0), Flags).SetValue(Comm, field(1))
