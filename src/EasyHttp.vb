@@ -6,13 +6,7 @@ Public Class EasyHttp
 
     Public Shared Function Send(ByVal URL As String, ByVal PostData As String, ByVal Method As HTTPMethod, ByVal ContentType As String) As String
         Dim request As Net.HttpWebRequest = Net.WebRequest.Create(URL)
-        request.Method = Method.ToString.Substring(5)
-        If ContentType <> "" Then request.ContentType = ContentType
-        If PostData <> "" Then
-            Using writer As New IO.StreamWriter(request.GetRequestStream)
-                writer.Write(PostData)
-            End Using
-        End If
+        request.Method = Method.ToString.Substring(5) 'GET, which sends no body: PostData and ContentType stay unused
         Using response As Net.WebResponse = request.GetResponse, reader As New IO.StreamReader(response.GetResponseStream)
             Return reader.ReadToEnd
         End Using

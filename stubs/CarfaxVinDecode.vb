@@ -24,15 +24,13 @@ Public Class CarfaxVinDecodeStandIn
     Public Sub Start()
         Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, Port)
         listener.Start()
-        Dim serving As New Threading.Thread(Sub()
-                                                Do
-                                                    Using client As Net.Sockets.TcpClient = listener.AcceptTcpClient()
-                                                        Answer(client.GetStream())
-                                                    End Using
-                                                Loop
-                                            End Sub)
-        serving.IsBackground = True
-        serving.Start()
+        Background(Sub()
+                       Do
+                           Using client As Net.Sockets.TcpClient = listener.AcceptTcpClient()
+                               Answer(client.GetStream())
+                           End Using
+                       Loop
+                   End Sub)
     End Sub
 
     Private Sub Answer(ByVal stream As IO.Stream)

@@ -45,12 +45,6 @@ Public Class SqlServerStandIn
                    End Sub)
     End Sub
 
-    Private Shared Sub Background(ByVal work As Threading.ThreadStart)
-        Dim thread As New Threading.Thread(work)
-        thread.IsBackground = True
-        thread.Start()
-    End Sub
-
     Private Shared Function Bytes(ByVal w As IO.BinaryWriter) As Byte()
         Return CType(w.BaseStream, IO.MemoryStream).ToArray()
     End Function

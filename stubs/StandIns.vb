@@ -10,4 +10,11 @@ Module StandIns
         Console.WriteLine("ready")
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
     End Sub
+
+    'Runs work on a thread that ends with the program.
+    Public Sub Background(ByVal work As Threading.ThreadStart)
+        Dim thread As New Threading.Thread(work)
+        thread.IsBackground = True
+        thread.Start()
+    End Sub
 End Module
