@@ -127,8 +127,17 @@ Public Class Job
         Dim path As String = Work & url
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(path))
         IO.File.WriteAllText(path, "#!/bin/sh" & vbLf & "echo ""$0"" >> browser.log" & vbLf)
+        Executable(path)
+    End Sub
+
+    Public Shared Sub Executable(ByVal path As String)
         Process.Start("chmod", "+x " & Harness.Quote(path)).WaitForExit()
     End Sub
+
+    'The X window with exactly that title, or "".
+    Private Shared Function Find(ByVal title As String) As String
+        Return Harness.XDoTool("search --name " & Harness.Quote("^" & title & "$"))
+    End Function
 
     Public Function Opened() As String
         Return If(IO.File.Exists(Work & "browser.log"), IO.File.ReadAllText(Work & "browser.log").Trim(), "")
@@ -137,7 +146,7 @@ Public Class Job
     Public Function Window(ByVal title As String) As String
         Dim found As String = ""
         Harness.Eventually(Function()
-                               found = Harness.XDoTool("search --name " & Harness.Quote("^" & title & "$"))
+                               found = Find(title)
                                Return found <> ""
                            End Function)
         Return found.Split(ControlChars.Lf)(0)
@@ -150,7 +159,7 @@ Public Class Job
         Harness.Eventually(Function()
                                Harness.XDoTool("windowfocus " & found & " key Return")
                                Threading.Thread.Sleep(300)
-                               Return Harness.XDoTool("search --name " & Harness.Quote("^" & title & "$")) = ""
+                               Return Find(title) = ""
                            End Function)
     End Sub
 

@@ -93,7 +93,7 @@ Public Class JobTests
     <Test> Public Sub CopyLbrWaitsForStarToEnd()
         IO.File.WriteAllText(Job.Work & "new.lbr", "library")
         IO.File.Copy("/bin/sleep", Job.Work & "star")
-        Process.Start("chmod", "+x " & Harness.Quote(Job.Work & "star")).WaitForExit()
+        Job.Executable(Job.Work & "star")
         Dim star As Process = Process.Start(Job.Work & "star", "4")
         Job.Start("15", Job.Work & "new.lbr", Job.Work & "star.lbr")
         Threading.Thread.Sleep(2500)
