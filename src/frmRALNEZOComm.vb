@@ -823,7 +823,7 @@ Public Class frmRALNEZOComm
 
         For Each myrow In myData.Rows
 
-            LName = myrow("lname")
+            LName = myrow("lname").ToString
             Line = ""
             CustLine = ""
             If String.IsNullOrEmpty(LName) Then
@@ -942,7 +942,7 @@ Public Class frmRALNEZOComm
 
         Dim dcol As DataColumn
 
-        Dim sr As System.IO.StreamReader
+        Dim sr As System.IO.StreamReader = Nothing
         Dim SaveCtr As Integer
 
 
@@ -986,13 +986,13 @@ Public Class frmRALNEZOComm
         mydt.Columns.Add(dcol)
 
 
-        SaveCtr = 0
         berror = False
 
         Try
 
             For Each file In files
 
+                SaveCtr = 0
                 sr = New System.IO.StreamReader(file)
 
                 filedata = sr.ReadLine()
@@ -1032,12 +1032,12 @@ Public Class frmRALNEZOComm
                 mydt.Rows.Add(myrow)
 
                 sr.Close()
-                System.IO.File.Delete(file)
 
             Next
 
         Catch ex As Exception
 
+            If sr IsNot Nothing Then sr.Close()
             berror = True
 
         End Try
@@ -1093,6 +1093,9 @@ Public Class frmRALNEZOComm
             Next
 
             conn.Close()
+            For Each file In files
+                System.IO.File.Delete(file)
+            Next
 
         Catch ex As Exception
             conn.Close()

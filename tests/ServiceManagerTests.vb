@@ -21,11 +21,13 @@ Public Class ServiceManagerTests
     <Test> Public Sub ExportWritesVehiclesAndCustomersAndEmptiesTheTable()
         Dim vehicle As String = "stock, caryear, carmake, carfullmodel, engine, body, odometer, vin, license, carcomm, color, cyl, action, oldstock, lname"
         Harness.Insert("SMexport", vehicle, "S1", "2007", "HONDA", "ACCORD EX", "2.4L", "Sedan", 45123, "JHMCM565X7C000001", "ABC123", "Clean", "Blue", "4", "NEW", "S0", "")
+        Harness.Insert("SMexport", "stock, odometer", "S3", 7)
         Harness.Insert("SMexport", vehicle & ", fname, adr_no, adr_stn, zip, city, state, h_phone, w_phone, custcomm, ssn", "S2", "2000", "FORD", "F150 XLT", "4.6L", "Pickup", 98765, _
                        "1FTRX18L3YNA00001", "XYZ789", "Dent", "Red", "8", "SOLD", "", "Smith", "Pat", "12", "Main Street", "62701", "Springfield", "IL", "5550100", "5550101", "Regular", "000-00-0000")
         Job.Start("18", "4411")
         Job.Ends()
-        CollectionAssert.AreEqual({"""S1"",""2007"",""HONDA"",""ACCORD EX"",""2.4L"",""Sedan"",""45123"",""JHMCM565X7C000001"",""ABC123"",""Clean"",""Blue"",""4"",""NEW"",""S0"""}, Written("*.ama"))
+        CollectionAssert.AreEquivalent({"""S1"",""2007"",""HONDA"",""ACCORD EX"",""2.4L"",""Sedan"",""45123"",""JHMCM565X7C000001"",""ABC123"",""Clean"",""Blue"",""4"",""NEW"",""S0""", _
+                                        """S3"","""","""","""","""","""",""7"","""","""","""","""","""","""","""""}, Written("*.ama"))
         CollectionAssert.AreEqual({"""Smith"",""Pat"",""12"",""Main Street"",""62701"",""Springfield"",""IL"",""5550100"",""5550101"",""Regular""," & _
                                    """S2"",""2000"",""FORD"",""F150 XLT"",""4.6L"",""Pickup"",""98765"",""1FTRX18L3YNA00001"",""XYZ789"",""Dent"",""Red"",""8"",""000-00-0000"""}, Written("*.ams"))
         Assert.AreEqual(0, Harness.ServiceManager("SELECT * FROM SMexport").Rows.Count)
@@ -49,6 +51,15 @@ Public Class ServiceManagerTests
         CollectionAssert.AreEqual(New Object() {"S1", "RO100", 125.5D, New Date(2026, 12, 1), "01", "Oil change"}, rows(0).ItemArray)
         CollectionAssert.AreEqual(New Object() {"S2", "RO101", 80D, New Date(2026, 12, 2), "02", "Brakes"}, rows(1).ItemArray)
         Assert.IsEmpty(IO.Directory.GetFiles(Job.App, "*.ege"))
+    End Sub
+
+    <Test> Public Sub ImportThatCannotReachTheDatabaseKeepsItsFiles()
+        IO.File.WriteAllLines(Job.App & "SMinfo.ini", {"127.0.0.1", "SMSQL", "Nowhere", "sm", "sm"})
+        IO.File.WriteAllText(Job.App & "a.ege", """S1"",""RO100"",125.50,""2026-12-01"",""01"",""Oil change""" & vbCrLf)
+        Job.Start("19", "4411")
+        Job.Answer("Star Service Manager")
+        Job.Ends()
+        Assert.IsTrue(IO.File.Exists(Job.App & "a.ege"))
     End Sub
 
     <Test> Public Sub ImportWithABadDateSavesNothing()
