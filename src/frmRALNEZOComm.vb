@@ -738,9 +738,9 @@ Public Class frmRALNEZOComm
     End Sub
     Private Function StillRunning() As Boolean
         Dim CurrProcess As Process = Process.GetCurrentProcess
-        Dim LYRIC As String = CurrProcess.ProcessName
-        LYRIC = "star"
-        Dim processes As Process() = Process.GetProcessesByName(LYRIC)
+        Dim ProcessName As String = CurrProcess.ProcessName
+        ProcessName = "star"
+        Dim processes As Process() = Process.GetProcessesByName(ProcessName)
         If processes.Length = 1 Then
             Return True
         Else
@@ -811,7 +811,7 @@ Public Class frmRALNEZOComm
         Dim CustLine As String
         Dim CarLine As String
         Dim filespec As String
-        Dim SaveLine As String
+        Dim SaveFile As String
 
         Dim milesStr As String
 
@@ -849,11 +849,11 @@ Public Class frmRALNEZOComm
                 Line &= Chr(34) & myrow("action").ToString.Trim & Chr(34) & ","
                 Line &= Chr(34) & myrow("oldstock").ToString.Trim & Chr(34)
 
-                SaveLine = System.IO.Path.GetRandomFileName()
-                SaveLine = SaveLine.Replace(".", "")
-                SaveLine = Gdirname & "\" & SaveLine & ".ama"
+                SaveFile = System.IO.Path.GetRandomFileName()
+                SaveFile = SaveFile.Replace(".", "")
+                SaveFile = Gdirname & "\" & SaveFile & ".ama"
 
-                System.IO.File.WriteAllText(SaveLine, Line)
+                System.IO.File.WriteAllText(SaveFile, Line)
 
             Else
 
@@ -888,10 +888,10 @@ Public Class frmRALNEZOComm
                 CustLine &= Chr(34) & myrow("cyl").ToString.Trim & Chr(34) & ","
                 CustLine &= Chr(34) & myrow("ssn").ToString.Trim & Chr(34)
 
-                SaveLine = System.IO.Path.GetRandomFileName()
-                SaveLine = SaveLine.Replace(".", "")
-                SaveLine = Gdirname & "\" & SaveLine & ".ams"
-                System.IO.File.WriteAllText(SaveLine, CustLine)
+                SaveFile = System.IO.Path.GetRandomFileName()
+                SaveFile = SaveFile.Replace(".", "")
+                SaveFile = Gdirname & "\" & SaveFile & ".ams"
+                System.IO.File.WriteAllText(SaveFile, CustLine)
 
             End If
 
@@ -933,7 +933,7 @@ Public Class frmRALNEZOComm
 
         Dim files As String()
         Dim file As String
-        Dim filename As String()
+        Dim fields As String()
         Dim filedata As String
         Dim delimStr = ","
         Dim delimiter As Char() = delimStr.ToCharArray()
@@ -996,36 +996,36 @@ Public Class frmRALNEZOComm
                 sr = New System.IO.StreamReader(file)
 
                 filedata = sr.ReadLine()
-                filename = filedata.Split(delimiter)
+                fields = filedata.Split(delimiter)
 
                 myrow = mydt.NewRow
 
 
-                mystring = filename(0)
+                mystring = fields(0)
                 mystring = mystring.Replace(Chr(34), "")
                 myrow.Item("stock_no") = mystring
                 SaveCtr = 1
 
-                mystring = filename(1)
+                mystring = fields(1)
                 mystring = mystring.Replace(Chr(34), "")
                 myrow.Item("ronum") = mystring
                 SaveCtr = 2
 
-                myrow.Item("roamt") = filename(2)
+                myrow.Item("roamt") = fields(2)
                 SaveCtr = 3
 
-                mystring = filename(3)
+                mystring = fields(3)
                 mystring = mystring.Replace(Chr(34), "")
                 rodate = Convert.ToDateTime(mystring)
                 myrow.Item("rodate") = rodate
                 SaveCtr = 4
 
-                mystring = filename(4)
+                mystring = fields(4)
                 mystring = mystring.Replace(Chr(34), "")
                 myrow.Item("roseq") = mystring
                 SaveCtr = 5
 
-                mystring = filename(5)
+                mystring = fields(5)
                 mystring = mystring.Replace(Chr(34), "")
                 myrow.Item("rodescr") = mystring
 
@@ -1149,7 +1149,7 @@ Public Class frmRALNEZOComm
 
         Dim myrow As DataRow
         Dim WriteLine As String
-        Dim SaveLine As String
+        Dim SaveFile As String
         Dim myDate As Date
         Dim egrdate As String
 
@@ -1166,11 +1166,11 @@ Public Class frmRALNEZOComm
             WriteLine &= Chr(34) & myrow("egrworkreq").ToString.Trim & Chr(34)
             WriteLine += Environment.NewLine
 
-            SaveLine = System.IO.Path.GetRandomFileName()
-            SaveLine = SaveLine.Replace(".", "")
-            SaveLine = Gdirname & "\" & SaveLine & ".egr"
+            SaveFile = System.IO.Path.GetRandomFileName()
+            SaveFile = SaveFile.Replace(".", "")
+            SaveFile = Gdirname & "\" & SaveFile & ".egr"
 
-            System.IO.File.WriteAllText(SaveLine, WriteLine)
+            System.IO.File.WriteAllText(SaveFile, WriteLine)
 
         Next
 
@@ -1211,7 +1211,7 @@ Public Class frmRALNEZOComm
         Dim retcode As Integer = 0
         Dim trimStr As String = ""
 
-        Dim r As String
+        Dim url As String
         Dim xMLDoc As New XmlDocument
         Dim XMLNodeList As XmlNodeList
         Dim CurrentNode As XmlNode
@@ -1296,15 +1296,15 @@ Public Class frmRALNEZOComm
         Me.Refresh()
 
         'method to run: /?UID=[your uid]&VIN=[the vin to decode]&REQUEST=[request to make]
-        r = "http://socket.carfax.com:8080/?UID=" & myuid & "&VIN=" & VIN & "&REQUEST=VDX"
+        url = "http://socket.carfax.com:8080/?UID=" & myuid & "&VIN=" & VIN & "&REQUEST=VDX"
 
-        Dim s As String
-        s = EasyHttp.Send(r, "", EasyHttp.HTTPMethod.HTTP_GET, "")
+        Dim response As String
+        response = EasyHttp.Send(url, "", EasyHttp.HTTPMethod.HTTP_GET, "")
 
-        retcode = CInt(Mid(s, 1, 3))
+        retcode = CInt(Mid(response, 1, 3))
 
         If retcode = 500 Then 'success
-            trimStr = Mid(s, 6)
+            trimStr = Mid(response, 6)
 
 
             'save to file
@@ -1451,7 +1451,7 @@ Public Class frmRALNEZOComm
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
         Dim Index As Integer
-        Dim Agree As Shoptype
+        Dim Comp As Shoptype
         Dim tval As String()
         Dim tvar As String
 
@@ -1485,14 +1485,14 @@ Public Class frmRALNEZOComm
             tval = IO.File.ReadAllLines(PSPath2 & "CARFAXCompinfo.txt")
             tvar = tval(0)
             tval = tvar.Split(vbTab)
-            Agree.Name = tval(0).Trim
-            Agree.Phone = tval(1).Trim
-            Agree.Address1 = Mid(tval(2), 1, 60).Trim
-            Agree.Address2 = Mid(tval(2), 60, 120).Trim
-            Agree.City = tval(3).Trim
-            Agree.STATE = tval(4).Trim
-            Agree.ZIP = tval(5).Trim
-            Agree.SerialNo = tval(6).Trim
+            Comp.Name = tval(0).Trim
+            Comp.Phone = tval(1).Trim
+            Comp.Address1 = Mid(tval(2), 1, 60).Trim
+            Comp.Address2 = Mid(tval(2), 60, 120).Trim
+            Comp.City = tval(3).Trim
+            Comp.STATE = tval(4).Trim
+            Comp.ZIP = tval(5).Trim
+            Comp.SerialNo = tval(6).Trim
 
             Me.rtbAgreement.Visible = False
             Me.rtbFirstDownload.Visible = True
@@ -1968,8 +1968,8 @@ Public Class frmRALNEZOComm
         Dim file As System.IO.TextWriter
         Dim out_file As String
         Dim result As Boolean = False
-        Dim semicomma As String
-        Dim placeholder As String
+        Dim separator As String
+        Dim quote As String
         Dim Mgmt_type As String
         Dim odometer As String
         Dim transmiss As String
@@ -1977,8 +1977,8 @@ Public Class frmRALNEZOComm
         Dim myrec As Shoptype
         Dim FTPFileName As String = ""
 
-        semicomma = Chr(34) & "|" & Chr(34)
-        placeholder = Chr(34)
+        separator = Chr(34) & "|" & Chr(34)
+        quote = Chr(34)
         odometer = ""
         transmiss = " "
         Mgmt_type = " "
@@ -2029,20 +2029,20 @@ Public Class frmRALNEZOComm
             ' myfields(9), Temporary Repair Codes
             ' myfields(10), APC CAPS OP Codes
 
-            out_file = placeholder & ReplaceNTrim(myfields(1)) & semicomma
-            out_file &= ReplaceNTrim(myfields(2)) & semicomma
-            out_file &= ReplaceNTrim(myfields(3)) & semicomma
-            out_file &= ReplaceNTrim(myfields(4)) & semicomma
-            out_file &= ReplaceNTrim(odometer) & semicomma
-            out_file &= ReplaceNTrim(myfields(6)) & semicomma
-            out_file &= ReplaceNTrim(myrec.Name) & semicomma & ReplaceNTrim(myrec.Phone) & semicomma & _
-                ReplaceNTrim(myrec.Address1) & semicomma & ReplaceNTrim(myrec.Address2) & semicomma
-            out_file &= ReplaceNTrim(myrec.City) & semicomma & ReplaceNTrim(myrec.STATE) & semicomma & _
-                ReplaceNTrim(myrec.ZIP) & semicomma & ReplaceNTrim(myrec.SerialNo) & semicomma
-            out_file &= ReplaceNTrim(myfields(7)) & semicomma & ReplaceNTrim(myfields(8)) & semicomma & _
-                ReplaceNTrim(myfields(9)) & semicomma & semicomma & ReplaceNTrim(myfields(10)) & semicomma & _
-                ReplaceNTrim(transmiss) & semicomma & "" & semicomma
-            out_file &= "" & semicomma & "" & semicomma & "" & semicomma & Mgmt_type & semicomma & "RALNEZO" & placeholder
+            out_file = quote & ReplaceNTrim(myfields(1)) & separator
+            out_file &= ReplaceNTrim(myfields(2)) & separator
+            out_file &= ReplaceNTrim(myfields(3)) & separator
+            out_file &= ReplaceNTrim(myfields(4)) & separator
+            out_file &= ReplaceNTrim(odometer) & separator
+            out_file &= ReplaceNTrim(myfields(6)) & separator
+            out_file &= ReplaceNTrim(myrec.Name) & separator & ReplaceNTrim(myrec.Phone) & separator & _
+                ReplaceNTrim(myrec.Address1) & separator & ReplaceNTrim(myrec.Address2) & separator
+            out_file &= ReplaceNTrim(myrec.City) & separator & ReplaceNTrim(myrec.STATE) & separator & _
+                ReplaceNTrim(myrec.ZIP) & separator & ReplaceNTrim(myrec.SerialNo) & separator
+            out_file &= ReplaceNTrim(myfields(7)) & separator & ReplaceNTrim(myfields(8)) & separator & _
+                ReplaceNTrim(myfields(9)) & separator & separator & ReplaceNTrim(myfields(10)) & separator & _
+                ReplaceNTrim(transmiss) & separator & "" & separator
+            out_file &= "" & separator & "" & separator & "" & separator & Mgmt_type & separator & "RALNEZO" & quote
 
             file.WriteLine(out_file)
 
@@ -2091,18 +2091,18 @@ Public Class frmRALNEZOComm
     End Sub
 
     Private Sub btnTransOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTransOK.Click
-        Dim tval As Integer
+        Dim Index As Integer
         Dim trans As String = ""
-        tval = Me.dgvCars.SelectedRows(0).Cells("Number").Value - 1
+        Index = Me.dgvCars.SelectedRows(0).Cells("Number").Value - 1
 
-        trans = Me.dgvCars.Rows(tval).Cells("trans").Value.ToString.Trim
-        If Me.rbTrans2.Checked = True Then trans = Me.dgvCars.Rows(tval).Cells("transOpt1").Value.ToString.Trim
-        If Me.rbTrans3.Checked = True Then trans = Me.dgvCars.Rows(tval).Cells("transOpt2").Value.ToString.Trim
-        Me.Summary(tval + 1) = Me.txtVin.Text & "," & Me.dgvCars.Rows(tval).Cells("year").Value.ToString.Trim & "," & Me.dgvCars.Rows(tval).Cells("make").Value.ToString.Trim & "," & Me.dgvCars.Rows(tval).Cells("Series").Value.ToString.Trim & "," & _
-            Me.dgvCars.Rows(tval).Cells("Submodel").Value.ToString.Trim & "," & Me.dgvCars.Rows(tval).Cells("Engine").Value.ToString.Trim & "," & _
-                    trans & "," & Me.dgvCars.Rows(tval).Cells("body").Value.ToString.Trim & "," & Me.dgvCars.Rows(tval).Cells("Engnum").Value.ToString.Trim
+        trans = Me.dgvCars.Rows(Index).Cells("trans").Value.ToString.Trim
+        If Me.rbTrans2.Checked = True Then trans = Me.dgvCars.Rows(Index).Cells("transOpt1").Value.ToString.Trim
+        If Me.rbTrans3.Checked = True Then trans = Me.dgvCars.Rows(Index).Cells("transOpt2").Value.ToString.Trim
+        Me.Summary(Index + 1) = Me.txtVin.Text & "," & Me.dgvCars.Rows(Index).Cells("year").Value.ToString.Trim & "," & Me.dgvCars.Rows(Index).Cells("make").Value.ToString.Trim & "," & Me.dgvCars.Rows(Index).Cells("Series").Value.ToString.Trim & "," & _
+            Me.dgvCars.Rows(Index).Cells("Submodel").Value.ToString.Trim & "," & Me.dgvCars.Rows(Index).Cells("Engine").Value.ToString.Trim & "," & _
+                    trans & "," & Me.dgvCars.Rows(Index).Cells("body").Value.ToString.Trim & "," & Me.dgvCars.Rows(Index).Cells("Engnum").Value.ToString.Trim
 
-        IO.File.WriteAllText(Me.VINSaveFile, Me.Summary(tval + 1))
+        IO.File.WriteAllText(Me.VINSaveFile, Me.Summary(Index + 1))
         Application.Exit()
     End Sub
 
