@@ -1,4 +1,4 @@
-'J8 behind the CARFAX licence check, where a licensed dealer goes on: the form made as the program makes it, without
+'The VIN decode (mode 8) behind the CARFAX licence check, where a licensed dealer goes on: the form made as the program makes it, without
 'its Load (whose command line would be the test runner's), its panels hidden as Load hides them, then what its own code calls.
 Public Class VinDecodeTests
     Private Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
