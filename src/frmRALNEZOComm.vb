@@ -166,7 +166,6 @@ Public Class frmRALNEZOComm
 
     Sub test()
         Dim str As String = ""
-        Dim resp As String = ""
 
         TraceString &= "Internet test method 1-"
         str = "http://www.dealerportal.example"
@@ -174,7 +173,6 @@ Public Class frmRALNEZOComm
     End Sub
     Sub test2()
         Dim str As String = ""
-        Dim resp As String = ""
 
         TraceString &= "Internet test method 2-"
         str = "http://www.dealerportal.example"
@@ -228,10 +226,7 @@ Public Class frmRALNEZOComm
 
     End Sub
     Private Sub RemoteAssistance(ByVal address As String)
-        Dim Url As String = ""
-        Dim resp As String = ""
-        Url = address
-        Process.Start(Url)
+        Process.Start(address)
         Application.Exit()
     End Sub
     Private Sub GetPresentedByInfo(ByVal ReadPath As String, Optional ByVal SavePath As String = "NotPassed")
@@ -363,7 +358,6 @@ Public Class frmRALNEZOComm
     Private Sub Purchase(ByVal phone As String, ByVal compname As String, ByVal Name As String, ByVal Thedir As String, ByVal website As String, ByVal CompAbbr As String)
         Dim url As String = ""
         Dim response As String = ""
-        Dim RowCount As Integer = 0
 
         If Thedir = "" Then
             Thedir = CurDir()
@@ -437,8 +431,7 @@ Public Class frmRALNEZOComm
     End Sub
 
     Private Sub Paysafe(ByVal serial As String, ByVal amount As Decimal)
-        Dim url As String = "https://www.fnicentral.com/MerchSvc/9108/Default.aspx?paymt=" & amount.ToString
-        url = "https://www.fnicentral.com/MerchSvc/"
+        Dim url As String = "https://www.fnicentral.com/MerchSvc/"
         url &= serial & "/Default.aspx?paymt=" & amount.ToString
 
         Process.Start(url)
@@ -737,10 +730,7 @@ Public Class frmRALNEZOComm
 
     End Sub
     Private Function StillRunning() As Boolean
-        Dim CurrProcess As Process = Process.GetCurrentProcess
-        Dim ProcessName As String = CurrProcess.ProcessName
-        ProcessName = "star"
-        Dim processes As Process() = Process.GetProcessesByName(ProcessName)
+        Dim processes As Process() = Process.GetProcessesByName("star")
         If processes.Length = 1 Then
             Return True
         Else
@@ -809,16 +799,12 @@ Public Class frmRALNEZOComm
         Dim miles As Integer
 
         Dim CustLine As String
-        Dim CarLine As String
-        Dim filespec As String
         Dim SaveFile As String
 
         Dim milesStr As String
 
 
         CustLine = ""
-        CarLine = ""
-        filespec = ""
 
 
         For Each myrow In myData.Rows
@@ -916,7 +902,6 @@ Public Class frmRALNEZOComm
     Private Sub SMimport(ByVal Serial As String)
 
 
-        Dim dirname As String
         Dim Gdirname As String
         Dim Ghasinfo As Boolean
 
@@ -954,9 +939,7 @@ Public Class frmRALNEZOComm
 
         ' get all .ege files in the Star directory 
 
-        dirname = Gdirname
-
-        files = System.IO.Directory.GetFiles(dirname, "*.ege", IO.SearchOption.TopDirectoryOnly)
+        files = System.IO.Directory.GetFiles(Gdirname, "*.ege", IO.SearchOption.TopDirectoryOnly)
 
         'create datatable (in memory)
         mydt = New DataTable()
@@ -1411,19 +1394,19 @@ Public Class frmRALNEZOComm
 
             Select Case retcode
                 Case 600
-                    Results(0) = "Error " & CStr(retcode) & ": No Data available"
+                    Results(0) = "Error " & retcode & ": No Data available"
                 Case 800
-                    Results(0) = "Error " & CStr(retcode) & ": Invalid VIN"
+                    Results(0) = "Error " & retcode & ": Invalid VIN"
                 Case 900
-                    Results(0) = "Error " & CStr(retcode) & ": Service Unavailable"
+                    Results(0) = "Error " & retcode & ": Service Unavailable"
                 Case 901
-                    Results(0) = "Error " & CStr(retcode) & ": Transaction Error"
+                    Results(0) = "Error " & retcode & ": Transaction Error"
                 Case 903
-                    Results(0) = "Error " & CStr(retcode) & ": Denied due to Account Status"
+                    Results(0) = "Error " & retcode & ": Denied due to Account Status"
                 Case 904
-                    Results(0) = "Error " & CStr(retcode) & ": Security Violation: Invalid IP Address used"
+                    Results(0) = "Error " & retcode & ": Security Violation: Invalid IP Address used"
                 Case 905
-                    Results(0) = "Error " & CStr(retcode) & ": Username/password cannot be authenticated or code supplied is not valid"
+                    Results(0) = "Error " & retcode & ": Username/password cannot be authenticated or code supplied is not valid"
             End Select
             selectResults(0)
 
