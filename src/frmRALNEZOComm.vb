@@ -283,12 +283,12 @@ Public Class frmRALNEZOComm
                 If MyXmlNodes.Count >= 1 Then
                     cust_website = MyXmlNodes(0).InnerText
                 End If
-                str = cust_serial & Chr(9) & cust_name & Chr(9) & _
-            cust_descrip & Chr(9) & _
-            cust_phone & Chr(9) & _
-            cust_phone & Chr(9) & _
-            cust_website & Chr(9) & _
-            cust_website & Chr(9)
+                str = cust_serial & vbTab & cust_name & vbTab & _
+            cust_descrip & vbTab & _
+            cust_phone & vbTab & _
+            cust_phone & vbTab & _
+            cust_website & vbTab & _
+            cust_website & vbTab
                 IO.File.WriteAllText(SavePath + "\STARCOMP.IN", str)
             End If
             'look up data from the Internet
@@ -324,31 +324,31 @@ Public Class frmRALNEZOComm
                     If Not IsDBNull(ds.Tables("sales_company").Rows(0).Item("sco_zip")) Then CompRec.ZIP = ds.Tables("sales_company").Rows(0).Item("sco_zip")
                     If Not IsDBNull(ds.Tables("sales_company").Rows(0).Item("sco_remote")) Then RemoteAccess = ds.Tables("sales_company").Rows(0).Item("sco_remote")
 
-                    str = cust_serial & Chr(9) & cust_name & Chr(9) & _
-                        cust_descrip & Chr(9) & _
-                        cust_phone & Chr(9) & _
-                        supportphone & Chr(9) & _
-                        cust_website & Chr(9) & _
-                        SupportSite & Chr(9) & _
-                        SignupSite & Chr(9) & _
-                        RelicSite & Chr(9) & _
-                        RemoteAccess & Chr(9) & _
-                        supportemail & Chr(9) & _
-                        ShopEmail & Chr(9) & _
-                        supportphone & Chr(9) & _
-                        cust_website & Chr(9) & _
-                        SignupSite & Chr(9) & _
-                        SupportSite & Chr(9) & _
-                        RelicSite & Chr(9) & _
-                        CompRec.Address1 & Chr(9) & _
-                        CompRec.City & Chr(9) & _
-                        CompRec.STATE & Chr(9) & _
-                        CompRec.ZIP & Chr(9) & _
+                    str = cust_serial & vbTab & cust_name & vbTab & _
+                        cust_descrip & vbTab & _
+                        cust_phone & vbTab & _
+                        supportphone & vbTab & _
+                        cust_website & vbTab & _
+                        SupportSite & vbTab & _
+                        SignupSite & vbTab & _
+                        RelicSite & vbTab & _
+                        RemoteAccess & vbTab & _
+                        supportemail & vbTab & _
+                        ShopEmail & vbTab & _
+                        supportphone & vbTab & _
+                        cust_website & vbTab & _
+                        SignupSite & vbTab & _
+                        SupportSite & vbTab & _
+                        RelicSite & vbTab & _
+                        CompRec.Address1 & vbTab & _
+                        CompRec.City & vbTab & _
+                        CompRec.STATE & vbTab & _
+                        CompRec.ZIP & vbTab & _
                         vbCr & vbLf
-                    str &= "SWSerNo" & Chr(9) & "SName" & Chr(9) & "SName2" & Chr(9) & "sphone" & Chr(9) & "supportphone" & Chr(9) & _
-                            "swebsite" & Chr(9) & "SupportSite" & Chr(9) & "SignupSite" & Chr(9) & "RelicSite" & Chr(9) & _
-                            "RemoteSite" & Chr(9) & "semail" & Chr(9) & "supportemail" & Chr(9) & _
-                            "supportphone" & Chr(9) & "swebsite" & Chr(9) & "SignupSite" & Chr(9) & "SupportSite" & Chr(9) & "RelicSite" & Chr(9) & "address" & Chr(9) & "City" & Chr(9) & "State" & Chr(9) & "Zip"
+                    str &= "SWSerNo" & vbTab & "SName" & vbTab & "SName2" & vbTab & "sphone" & vbTab & "supportphone" & vbTab & _
+                            "swebsite" & vbTab & "SupportSite" & vbTab & "SignupSite" & vbTab & "RelicSite" & vbTab & _
+                            "RemoteSite" & vbTab & "semail" & vbTab & "supportemail" & vbTab & _
+                            "supportphone" & vbTab & "swebsite" & vbTab & "SignupSite" & vbTab & "SupportSite" & vbTab & "RelicSite" & vbTab & "address" & vbTab & "City" & vbTab & "State" & vbTab & "Zip"
 
                     IO.File.WriteAllText(SavePath & "\starcomp.in", str)
                 End If ' rowcnt>0
